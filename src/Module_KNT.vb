@@ -698,7 +698,7 @@ Module Module_KNT
         rKontrahent = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & "!NIEOKREŚLONY!" & "'") '#CDN.Kontrahenci
 
         ' kod ISO Kraju
-        If __Nip_ISO <> "BRAK" Then rKontrahent.KrajISO = (pom_tab_TraNag_row(__Nip_ISO) & "").ToString.Replace(" ", "").Replace("-", "").Trim
+        If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then rKontrahent.KrajISO = (pom_tab_TraNag_row(__Nip_ISO) & "").ToString.Replace(" ", "").Replace("-", "").Trim
 
         ' NIP
         If (pom_tab_TraNag_row(__Nip) & "").ToString.Trim <> "" Then
@@ -770,7 +770,7 @@ Module Module_KNT
                         ' The text in the country column is removed from the NIP before matching
                         ' Knt_Nip. For example, country "DE" and NIP "DE123456789" give
                         ' "123456789".
-                        If __Nip_ISO <> "BRAK" Then
+                        If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then
                             'powiekszony nip = nip kraju + nip
                             PomNip = PomNip.Replace(pom_tab_TraNag_row(__Nip_ISO) & "", "")
                         End If
@@ -794,7 +794,7 @@ Module Module_KNT
                 ' never to a lookup by code.
                 Try
                     If PomNip <> "" Then
-                        If __Nip_ISO <> "BRAK" Then
+                        If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then
                             'powiekszony nip = nip kraju + nip
                             PomNip = PomNip.Replace(pom_tab_TraNag_row(__Nip_ISO) & "", "")
                         End If
