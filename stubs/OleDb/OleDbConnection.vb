@@ -1,5 +1,4 @@
 ' Stand-in for the ACE OLE DB provider (Microsoft.ACE.OLEDB.12.0) off Windows, using ExcelDataReader.
-Imports System.Collections.Generic
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports ExcelDataReader
