@@ -61,13 +61,10 @@ Public Module Pomocnicze
         Return String.Join(vbLf, Application.OpenForms.OfType(Of JK_Form_Status)().Select(Function(o) o.RichTextBox_Opis.Text))
     End Function
 
-    ''' <summary>A sheet's rows as the OLE DB read gives them; cells are given row by row.</summary>
-    Public Function Dane(kolumny As String, ParamArray komorki() As Object) As DataTable
+    ''' <summary>An empty sheet with these columns, typed as the OLE DB read leaves mixed cells.</summary>
+    Public Function Dane(kolumny As String) As DataTable
         Dim t As New DataTable
         For Each k In kolumny.Split(","c) : t.Columns.Add(k.Trim, GetType(Object)) : Next
-        For i = 0 To komorki.Length - 1 Step t.Columns.Count
-            t.Rows.Add(komorki.Skip(i).Take(t.Columns.Count).Select(Function(c) If(c, DBNull.Value)).ToArray)
-        Next
         Return t
     End Function
 

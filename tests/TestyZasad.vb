@@ -88,7 +88,7 @@ Public Class TestyZasad
         Ustaw("STAWKA_VAT", "BRAK", "NETTOWal_0", "n0", "NETTOWal_8", "n8", "NETTOWal_23", "n23", "VATWal_23", "v23")
         Dim t = Arkusz({"K1", "", "A/1", 0.23, 10})
         t.Columns.Add("n0") : t.Columns.Add("n8") : t.Columns.Add("n23") : t.Columns.Add("v23")
-        t.Rows(0).ItemArray = t.Rows(0).ItemArray.Take(14).Concat({"50", "0", "100", "23"}).ToArray
+        t.Rows(0)("n0") = "50" : t.Rows(0)("n8") = "0" : t.Rows(0)("n23") = "100" : t.Rows(0)("v23") = "23"
         Importuj(t)
 
         Dim e = Elementy(Zapisy()(0))
