@@ -327,6 +327,9 @@ Public Class Form1
                                     End If
 
                                     Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & __Registry.Dokument & ") duplikacja z dokumentem(ami): " & nr_VAT, False, "", False, False)
+                                    If __Licznik_A = 0 Then
+                                        JK_OPT_Sesja = JK_OPT_Login.CreateSession
+                                    End If
 
                                 End If
 
@@ -445,7 +448,7 @@ Public Class Form1
 
                             If Generuj_Dokument_Marzy Then
                                 If __Kolumna_z_wartoscia_Marzy.ToString.Trim.ToUpper <> "BRAK" Then
-                                    __KwotaMarzy = _DataTable_Row(__Kolumna_z_wartoscia_Marzy)
+                                    __KwotaMarzy = _DataTable_Row(__Kolumna_z_wartoscia_Marzy) & ""
                                 End If
                             End If
 

@@ -161,8 +161,10 @@ Public Class TestyZasad
         Dim t = Arkusz({"K1", "", "A/1", 0.23, 10}, {"K2", "", "A/2", 0.23, 10}, {"K3", "", "A/3", 0.23, 10})
         Importuj(t)
         Assert.AreEqual(3, Zapisy().Count)
+        ' Refused entries are dropped with their session: only the new row is saved.
+        t.Rows.Add(Arkusz({"K4", "", "A/4", 0.23, 10}).Rows(0).ItemArray)
         Importuj(t)
-        Assert.AreEqual(3, Zapisy().Count)
+        CollectionAssert.AreEqual({"A/1", "A/2", "A/3", "A/4"}, Zapisy().Cast(Of DataRow).Select(Function(r) r("van_dokument")))
         StringAssert.Contains("(A/1) duplikacja z dokumentem(ami): Lp VAT2: 1 dokument: A/1", Status())
     End Sub
 
@@ -170,13 +172,15 @@ Public Class TestyZasad
     Public Sub Dokument_VAT_marza_dla_sprzedazy_typu_M()
         Ustaw("Nazwa kolumny z typem dokumentu", "typ", "Nazwa kolumny z wartością marży", "marza",
               "Symbol rejestru dla Dok.rozliczenia marży", "MARZA", "Kod procedury marży", "MR_T")
-        Dim t = Arkusz({"K1", "", "M/1", "0", 500})
+        Dim t = Arkusz({"K1", "", "M/1", "0", 500}, {"K2", "", "FV/9", 0.23, 100})
         t.Columns.Add("typ") : t.Columns.Add("marza")
         t.Rows(0)("typ") = "m" : t.Rows(0)("marza") = "123.46"
         Importuj(t)
 
         Dim z = Zapisy()
-        Assert.AreEqual(2, z.Count)
+        Assert.AreEqual(3, z.Count)
+        ' An ordinary row with empty type and margin cells keeps its element.
+        Assert.AreEqual(1, Elementy(z(2)).Count)
         Assert.AreEqual("MR_T", z(0)("van_kodyjpk"))
         Assert.AreEqual(2, Elementy(z(0))(0)("vae_flaga"))
         Assert.AreEqual({"MARZA", z(0)("van_vanid")}, {z(1)("van_rejestr"), z(1)("van_zrodlovanid")})
