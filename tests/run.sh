@@ -10,8 +10,11 @@ runner=$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')nunit.cons
 cp -r "$runner"/. "$out"/
 cd "$out"
 set +e
-MONO_IOMAP=all mono nunit3-console.exe JK_ImportVAT_AUTO1.Tests.dll --inprocess --result=TestResult.xml
+# A HOME of its own: Mono keeps the user's registry, where the tests store their settings, under HOME.
+home=$(mktemp -d)
+MONO_IOMAP=all HOME="$home" mono nunit3-console.exe JK_ImportVAT_AUTO1.Tests.dll --inprocess --result=TestResult.xml
 rc=$?
+rm -rf "$home"
 set -e
 passed=$(grep -o '<test-run [^>]*' TestResult.xml | grep -o ' passed="[0-9]*"' | grep -o '[0-9]*')
 failed=$(grep -o '<test-run [^>]*' TestResult.xml | grep -o ' failed="[0-9]*"' | grep -o '[0-9]*')
