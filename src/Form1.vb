@@ -213,13 +213,15 @@ Public Class Form1
                                         ' is saved only when the count reaches the "Co ile
                                         ' dokumentów zapisywać do bazy" setting (default 1), so
                                         ' with a setting of 10, ten entries stay pending in one
-                                        ' session and are written by a single Save.
+                                        ' session and are written by a single Save. A margin
+                                        ' entry is saved at once, so that it gets its margin
+                                        ' document.
                                         __Licznik_A += 1
 
                                         ' CDbl fails on a non-numeric setting. The exception is
                                         ' caught below and reported as a VAT save error, and
                                         ' nothing is saved.
-                                        If __Licznik_A >= CDbl(Rejestr_Odczytaj("Co ile dokumentów zapisywać do bazy", False).ToString.Trim) Then
+                                        If __Licznik_A >= CDbl(Rejestr_Odczytaj("Co ile dokumentów zapisywać do bazy", False).ToString.Trim) Or (Generuj_Dokument_Marzy And ComboBox1.Text = "Sprzedaż" And __Typ_Dokumentu.Trim.ToUpper = "M") Then
 
                                             Form_Status_Dodaj_Opis("Zapis danych do SQL-a (Sesja.Save) ...", False, "", False, False)
                                             TSL_Status.Text = "Zapis danych do SQL-a (Sesja.Save) ..."
@@ -308,7 +310,7 @@ Public Class Form1
                                     ' A new session starts only after a save, so each batch of
                                     ' saved entries uses its own session. This check sits outside
                                     ' the try above and reads the setting again.
-                                    If __Licznik_A >= CDbl(Rejestr_Odczytaj("Co ile dokumentów zapisywać do bazy", False).ToString.Trim) Then
+                                    If __Licznik_A >= CDbl(Rejestr_Odczytaj("Co ile dokumentów zapisywać do bazy", False).ToString.Trim) Or (Generuj_Dokument_Marzy And ComboBox1.Text = "Sprzedaż" And __Typ_Dokumentu.Trim.ToUpper = "M") Then
                                         JK_OPT_Sesja = JK_OPT_Login.CreateSession
                                         __Licznik_A = 0
                                     End If
@@ -327,9 +329,7 @@ Public Class Form1
                                     End If
 
                                     Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & __Registry.Dokument & ") duplikacja z dokumentem(ami): " & nr_VAT, False, "", False, False)
-                                    If __Licznik_A = 0 Then
-                                        JK_OPT_Sesja = JK_OPT_Login.CreateSession
-                                    End If
+                                    JK_OPT_Sesja.CreateObject("CDN.RejestryVat").Delete(__Registry)
 
                                 End If
 
@@ -788,7 +788,17 @@ Public Class Form1
                 If Blad = "" Then
 
                     'Dla ostatniego kontrahenta
-                    JK_OPT_Sesja.Save()
+                    Try
+                        JK_OPT_Sesja.Save()
+                    Catch ex As Exception
+                        If Not IsNothing(ex.InnerException) Then
+                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message, False, "", False, False)
+                        Else
+                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message, False, "", False, False)
+                        End If
+                        ' The entry was not saved, so it gets no margin document.
+                        Generuj_Dokument_Marzy = False
+                    End Try
                     JK_Redukuj_Pamiec()
 
                     ' The margin document for the last entry follows the same rules as inside the
@@ -845,6 +855,18 @@ Public Class Form1
                     End If
 
                     Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & __Registry.Dokument & ") duplikacja z dokumentem(ami): " & nr_VAT, False, "", False, False)
+                    ' The refused entry leaves the session, and the entries accepted since the
+                    ' last save are written.
+                    JK_OPT_Sesja.CreateObject("CDN.RejestryVat").Delete(__Registry)
+                    Try
+                        JK_OPT_Sesja.Save()
+                    Catch ex As Exception
+                        If Not IsNothing(ex.InnerException) Then
+                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message, False, "", False, False)
+                        Else
+                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message, False, "", False, False)
+                        End If
+                    End Try
 
                 End If
             End If

@@ -161,26 +161,29 @@ Public Class TestyZasad
         Dim t = Arkusz({"K1", "", "A/1", 0.23, 10}, {"K2", "", "A/2", 0.23, 10}, {"K3", "", "A/3", 0.23, 10})
         Importuj(t)
         Assert.AreEqual(3, Zapisy().Count)
-        ' Refused entries are dropped with their session: only the new row is saved.
-        t.Rows.Add(Arkusz({"K4", "", "A/4", 0.23, 10}).Rows(0).ItemArray)
-        Importuj(t)
-        CollectionAssert.AreEqual({"A/1", "A/2", "A/3", "A/4"}, Zapisy().Cast(Of DataRow).Select(Function(r) r("van_dokument")))
+        ' Refused entries between accepted ones, and as the last one: only the new rows are saved.
+        Importuj(Arkusz({"K1", "", "A/1", 0.23, 10}, {"K4", "", "A/4", 0.23, 10}, {"K2", "", "A/2", 0.23, 10},
+                        {"K5", "", "A/5", 0.23, 10}, {"K6", "", "A/6", 0.23, 10}, {"K3", "", "A/3", 0.23, 10}))
+        CollectionAssert.AreEqual({"A/1", "A/2", "A/3", "A/4", "A/5", "A/6"}, Zapisy().Cast(Of DataRow).Select(Function(r) r("van_dokument")))
         StringAssert.Contains("(A/1) duplikacja z dokumentem(ami): Lp VAT2: 1 dokument: A/1", Status())
     End Sub
 
     <Test>
     Public Sub Dokument_VAT_marza_dla_sprzedazy_typu_M()
         Ustaw("Nazwa kolumny z typem dokumentu", "typ", "Nazwa kolumny z wartością marży", "marza",
-              "Symbol rejestru dla Dok.rozliczenia marży", "MARZA", "Kod procedury marży", "MR_T")
-        Dim t = Arkusz({"K1", "", "M/1", "0", 500}, {"K2", "", "FV/9", 0.23, 100})
+              "Symbol rejestru dla Dok.rozliczenia marży", "MARZA", "Kod procedury marży", "MR_T", "Co ile dokumentów zapisywać do bazy", "2")
+        Dim t = Arkusz({"K1", "", "M/1", "0", 500}, {"K3", "", "M/2", "0", 300}, {"K2", "", "FV/9", 0.23, 100})
         t.Columns.Add("typ") : t.Columns.Add("marza")
         t.Rows(0)("typ") = "m" : t.Rows(0)("marza") = "123.46"
+        t.Rows(1)("typ") = "M" : t.Rows(1)("marza") = "50"
         Importuj(t)
 
         Dim z = Zapisy()
-        Assert.AreEqual(3, z.Count)
+        Assert.AreEqual(5, z.Count)
+        ' Each margin entry gets its document, also between saves.
+        Assert.AreEqual({"MARZA", z(2)("van_vanid")}, {z(3)("van_rejestr"), z(3)("van_zrodlovanid")})
         ' An ordinary row with empty type and margin cells keeps its element.
-        Assert.AreEqual(1, Elementy(z(2)).Count)
+        Assert.AreEqual(1, Elementy(z(4)).Count)
         Assert.AreEqual("MR_T", z(0)("van_kodyjpk"))
         Assert.AreEqual(2, Elementy(z(0))(0)("vae_flaga"))
         Assert.AreEqual({"MARZA", z(0)("van_vanid")}, {z(1)("van_rejestr"), z(1)("van_zrodlovanid")})
@@ -202,6 +205,11 @@ Public Class TestyZasad
         Module_JK_Licencja._Licencja_WersjaNr = 2
         Assert.IsFalse(Odczytaj_Parametry_Kolumn(True))
         StringAssert.Contains("konfiguracji bazy klienta", Komunikaty.Last)
+        ' The final save fails (an amount beyond the register's columns): reported, then logged out.
+        Module_JK_Licencja._Licencja_WersjaNr = 0
+        Importuj(Arkusz({"K1", "", "A/1", 0.23, 1.0E+15}))
+        StringAssert.Contains("Błąd generowania zapisu VAT! (Sesja.Save)", Status())
+        Assert.IsNull(JK_OPT_Login)
     End Sub
 
 End Class

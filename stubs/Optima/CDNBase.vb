@@ -101,6 +101,11 @@ Namespace CDNBase
             Return o
         End Function
 
+        ' Takes the object out of the session, so Save does not write it.
+        Public Sub Delete(o As Object)
+            Sesja.Obiekty.Remove(o)
+        End Sub
+
         Public Function Item(filter As String) As Object
             Dim dt As DataTable = Tabela(Sesja.Login.ConnectionString, "SELECT * FROM cdn." & Tab & " WHERE " & filter & " ORDER BY " & KolumnaID & " LIMIT 1")
             If dt.Rows.Count = 0 Then Throw New KeyNotFoundException("Nie znaleziono obiektu " & Rodzaj & ": " & filter)
