@@ -726,23 +726,23 @@ Public Class Form1
                             ' single element from NETTOWal. This happens on every row, so several
                             ' rows with the same key become several elements of one entry.
                             If __NETTOWal_0.Trim.ToUpper <> "BRAK" Then
-                                If _DataTable_Row(__NETTOWal_0) & "" <> 0 Then
+                                If _DataTable_Row(__NETTOWal_0) & "" <> "" AndAlso _DataTable_Row(__NETTOWal_0) & "" <> 0 Then
                                     Dodaj_Element(0, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
                                 End If
                             End If
                             If __NETTOWal_8.Trim.ToUpper <> "BRAK" Then
-                                If _DataTable_Row(__NETTOWal_8) & "" <> 0 Then
+                                If _DataTable_Row(__NETTOWal_8) & "" <> "" AndAlso _DataTable_Row(__NETTOWal_8) & "" <> 0 Then
                                     Dodaj_Element(8, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
                                 End If
                             End If
                             If __NETTOWal_23.Trim.ToUpper <> "BRAK" Then
-                                If _DataTable_Row(__NETTOWal_23) & "" <> 0 Then
+                                If _DataTable_Row(__NETTOWal_23) & "" <> "" AndAlso _DataTable_Row(__NETTOWal_23) & "" <> 0 Then
                                     Dodaj_Element(23, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
                                 End If
                             End If
 
                         Else
-                            If _DataTable_Row(__NETTOWal) & "" <> 0 Then
+                            If _DataTable_Row(__NETTOWal) & "" <> "" AndAlso _DataTable_Row(__NETTOWal) & "" <> 0 Then
                                 Dodaj_Element(-1, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
                             End If
                         End If

@@ -89,11 +89,14 @@ Public Class TestyZasad
         Dim t = Arkusz({"K1", "", "A/1", 0.23, 10})
         t.Columns.Add("n0") : t.Columns.Add("n8") : t.Columns.Add("n23") : t.Columns.Add("v23")
         t.Rows(0)("n0") = "50" : t.Rows(0)("n8") = "0" : t.Rows(0)("n23") = "100" : t.Rows(0)("v23") = "23"
+        ' Empty cells for the other rates: the row still gives its 23% element.
+        t.Rows.Add(Arkusz({"K1", "", "A/1", 0.23, 10}).Rows(0).ItemArray)
+        t.Rows(1)("n23") = "200"
         Importuj(t)
 
         Dim e = Elementy(Zapisy()(0))
-        CollectionAssert.AreEqual({0D, 23D}, e.Cast(Of DataRow).Select(Function(r) CDec(r("vae_stawka"))))
-        CollectionAssert.AreEqual({50D, 100D}, e.Cast(Of DataRow).Select(Function(r) CDec(r("vae_netto"))))
+        CollectionAssert.AreEqual({0D, 23D, 23D}, e.Cast(Of DataRow).Select(Function(r) CDec(r("vae_stawka"))))
+        CollectionAssert.AreEqual({50D, 100D, 200D}, e.Cast(Of DataRow).Select(Function(r) CDec(r("vae_netto"))))
         Assert.AreEqual(23D, e(1)("vae_vat"))
     End Sub
 
