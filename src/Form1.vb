@@ -1249,7 +1249,7 @@ Public Class Form1
 
             Zapytanie_SQL = ""
             Try
-                Dim pom_Sortowanie As String = pom_Podmiot.Trim & IIf(pom_Podmiot.Trim <> "", ",", "") & pom_Numer_Przychod.Trim
+                Dim pom_Sortowanie As String = pom_Podmiot.Trim & IIf(pom_Podmiot.Trim <> "" And pom_Numer_Przychod.Trim <> "", ",", "") & pom_Numer_Przychod.Trim
 
                 'Sortuj po Podmiot
                 'Sortuj po numerze
@@ -1269,13 +1269,13 @@ Public Class Form1
                 ' than 1–4 keeps the partner+number order set above.
                 Select Case __Sortowanie
                     Case "1"
-                        pom_Sortowanie = pom_Podmiot.Trim & IIf(pom_Podmiot.Trim <> "", ",", "") & pom_Numer_Przychod.Trim
+                        pom_Sortowanie = pom_Podmiot.Trim & IIf(pom_Podmiot.Trim <> "" And pom_Numer_Przychod.Trim <> "", ",", "") & pom_Numer_Przychod.Trim
                     Case "2"
-                        pom_Sortowanie = pom_Numer_Przychod.Trim & IIf(pom_Podmiot.Trim <> "", "," & pom_Podmiot.Trim, "")
+                        pom_Sortowanie = pom_Numer_Przychod.Trim & IIf(pom_Podmiot.Trim <> "" And pom_Numer_Przychod.Trim <> "", ",", "") & pom_Podmiot.Trim
                     Case "3"
-                        pom_Sortowanie = __Data_sprzedazy_pom & "," & pom_Numer_Przychod.Trim & IIf(pom_Podmiot.Trim <> "", "," & pom_Podmiot.Trim, "")
+                        pom_Sortowanie = __Data_sprzedazy_pom & IIf(pom_Numer_Przychod.Trim <> "", "," & pom_Numer_Przychod.Trim, "") & IIf(pom_Podmiot.Trim <> "", "," & pom_Podmiot.Trim, "")
                     Case "4"
-                        pom_Sortowanie = __Data_sprzedazy_pom & "," & pom_Podmiot.Trim & IIf(pom_Podmiot.Trim <> "", ",", "") & pom_Numer_Przychod.Trim
+                        pom_Sortowanie = __Data_sprzedazy_pom & "," & pom_Podmiot.Trim & IIf(pom_Podmiot.Trim <> "" And pom_Numer_Przychod.Trim <> "", ",", "") & pom_Numer_Przychod.Trim
                 End Select
                 pom_Sortowanie = "order by " & pom_Sortowanie
 

@@ -59,6 +59,13 @@ Public Class TestyZadan
         Dim info = Application.OpenForms.OfType(Of JK_Komunikat_Form).Last
         StringAssert.Contains("Wczytano rekordów: 5", info.Label_Tekst.Text)
         info.Close()
+
+        ' No number column: sorting "2" orders by the contractor alone.
+        Ustaw("Numer dok przychody", "BRAK")
+        f.Button_Wczytaj.PerformClick()
+        f.ComboBox_Arkusz.SelectedIndex = 1
+        f.Button_WczytajArkusz.PerformClick()
+        CollectionAssert.AreEqual({"K100", "K100", "K200", "K300", "K400"}, _DataTable.Rows.Cast(Of DataRow).Select(Function(r) r("merchant_id")))
     End Sub
 
     <Test>
