@@ -1146,6 +1146,7 @@ Public Class Form1
         Dim fileReader As String = ""
 
         fileReader = cSpr.ReadToEnd()
+        cSpr.Close()
 
 
         Dim strSQL As String = ""

@@ -147,7 +147,7 @@ Public Class Form2
             zapytanie_2_start = "insert into JK_ImportVAT_AUTO1 (JK_ImportVAT_AUTO1_KNT, JK_ImportVAT_AUTO1_Opis, JK_ImportVAT_AUTO1_Sprzedaz, JK_ImportVAT_AUTO1_Zakup, JK_ImportVAT_AUTO1_String) values (N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "',N'"
             zapytanie_2_koniec = ",0)" & vbCrLf & vbCrLf
             For Each r In JK_Bibliotekax_4.JK_Module1.DGV_Par_Dodatkowe_Old
-                zapytanie_ = zapytanie_2_start & r(0) & "',N'" &
+                zapytanie_ = zapytanie_2_start & CStr(r(0)).Replace("'", "''") & "',N'" &
                              JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj(CStr(r(0)), False).ToString.Replace("'", "''") & "',N'" &
                              JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj(CStr(r(0)), False).ToString.Replace("'", "''") & "'" &
                              zapytanie_2_koniec

@@ -355,9 +355,9 @@ Module Module_KNT
                         Case "Rodzaj_zakupu"
                             __Rodzaj_zakupu = PomWartosc
                         Case "Rodzaj_zakupu_Mapowanie"
-                            ' PomWartosc already has '.' turned into '#', so a dot in a mapping
-                            ' entry becomes an extra split point below.
-                            __Rodzaj_zakupu_Mapowanie0 = PomWartosc
+                            ' Read again without '.' turned into '#', as the settings path
+                            ' does, so a dot in a mapping entry is no extra split point below.
+                            __Rodzaj_zakupu_Mapowanie0 = pomTR(IIf(Czy_Sprzedaz, "JK_ImportVAT_AUTO1_Sprzedaz", "JK_ImportVAT_AUTO1_Zakup")).ToString
                             __Rodzaj_zakupu_Mapowanie = New ArrayList
 
                             Try
@@ -397,7 +397,7 @@ Module Module_KNT
                         Case "Sposob_rozliczenia"
                             __Sposob_rozliczenia = PomWartosc
                         Case "Sposob_rozliczenia_Mapowanie"
-                            __Sposob_rozliczenia_Mapowanie0 = PomWartosc
+                            __Sposob_rozliczenia_Mapowanie0 = pomTR(IIf(Czy_Sprzedaz, "JK_ImportVAT_AUTO1_Sprzedaz", "JK_ImportVAT_AUTO1_Zakup")).ToString
 
                             __Sposob_rozliczenia_Mapowanie = New ArrayList
                             Try
