@@ -38,10 +38,12 @@ Public Class TestyZasad
         ' Creating switched off and no country column ("brak").
         f.CheckBox_Zakladac_KNT.Checked = False
         Ustaw("NIP kraj ISO", "brak")
-        Importuj(Arkusz({"GAMMA", "9999999999", "D/1", 0.23, 10}))
+        Importuj(Arkusz({"GAMMA", "9999999999", "D/1", 0.23, 10}, {"DELTA", "7777777702", "D/2", 0.23, 10}))
+        f.CheckBox_Tylko_Po_Nipie.Checked = False
+        Importuj(Arkusz({"EPSILON", "7777777702", "D/3", 0.23, 10}))
 
         Dim z = Zapisy()
-        CollectionAssert.AreEqual({"ALFA", "BETA", "ALFA", "1112223303", "!NIEOKREŚLONY!"}, z.Cast(Of DataRow).Select(AddressOf Kontrahent))
+        CollectionAssert.AreEqual({"ALFA", "BETA", "ALFA", "1112223303", "!NIEOKREŚLONY!", "BETA", "BETA"}, z.Cast(Of DataRow).Select(AddressOf Kontrahent))
         ' Creating switched off: the generic contractor carries the row's name and address.
         Assert.AreEqual("Nazwa GAMMA", z(4)("van_knt_nazwa1"))
         Assert.AreEqual("Ulica 1", z(4)("van_knt_ulica"))
