@@ -784,21 +784,25 @@ Public Class Form1
                     End Try
                 End If
 
+                ' A refused entry leaves the session. The save writes the last entry, or when it
+                ' was refused, the entries accepted since the last save.
+                If Blad <> "" Then JK_OPT_Sesja.CreateObject("CDN.RejestryVat").Delete(__Registry)
+                'Dla ostatniego kontrahenta
+                Try
+                    JK_OPT_Sesja.Save()
+                Catch ex As Exception
+                    If Not IsNothing(ex.InnerException) Then
+                        Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message, False, "", False, False)
+                    Else
+                        Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message, False, "", False, False)
+                    End If
+                    ' The entry was not saved, so it gets no margin document.
+                    Generuj_Dokument_Marzy = False
+                End Try
+
                 ' Sprawdzanie kontroli duplikatów
                 If Blad = "" Then
 
-                    'Dla ostatniego kontrahenta
-                    Try
-                        JK_OPT_Sesja.Save()
-                    Catch ex As Exception
-                        If Not IsNothing(ex.InnerException) Then
-                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message, False, "", False, False)
-                        Else
-                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message, False, "", False, False)
-                        End If
-                        ' The entry was not saved, so it gets no margin document.
-                        Generuj_Dokument_Marzy = False
-                    End Try
                     JK_Redukuj_Pamiec()
 
                     ' The margin document for the last entry follows the same rules as inside the
@@ -855,18 +859,6 @@ Public Class Form1
                     End If
 
                     Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! - (" & __Registry.Dokument & ") duplikacja z dokumentem(ami): " & nr_VAT, False, "", False, False)
-                    ' The refused entry leaves the session, and the entries accepted since the
-                    ' last save are written.
-                    JK_OPT_Sesja.CreateObject("CDN.RejestryVat").Delete(__Registry)
-                    Try
-                        JK_OPT_Sesja.Save()
-                    Catch ex As Exception
-                        If Not IsNothing(ex.InnerException) Then
-                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message & vbCrLf & ex.InnerException.Message, False, "", False, False)
-                        Else
-                            Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbCrLf & ex.Message, False, "", False, False)
-                        End If
-                    End Try
 
                 End If
             End If
