@@ -158,7 +158,7 @@ Public Class Form1
                         Button_Wczytaj.Enabled = False
                     End Try
 
-                    Dim pom_Podmiot As CDNHeal.Kontrahent = New CDNHeal.KontrahentClass
+                    Dim pom_Podmiot As CDNHeal.Kontrahent
                     Dim __Numer_Przychod As String = ""
                     ' The document number column depends on the import mode. "BRAK" leaves the
                     ' number empty, so rows are grouped by partner only.
@@ -1197,7 +1197,7 @@ Public Class Form1
             ' Without an open file connection there is nothing to list.
             If excelConnection Is Nothing OrElse excelConnection.State <> ConnectionState.Open Then Exit Sub
 
-            Dim Tabela_Arkuszy As New DataTable
+            Dim Tabela_Arkuszy As DataTable
             ' Lists worksheets and named ranges. TABLE_NAME is later used as the table in the
             ' SELECT.
             Tabela_Arkuszy = excelConnection.GetOleDbSchemaTable(System.Data.OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})

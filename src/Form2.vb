@@ -43,7 +43,6 @@ Public Class Form2
                             r.Cells("DGV_Check").Value = True
                         End If
                     Catch ex As Exception
-                        Dim i_ As Object = 0
                     End Try
                 Next
             End If

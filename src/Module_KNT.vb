@@ -566,9 +566,7 @@ Module Module_KNT
     ''' </summary>
     Public Function Dodaj_KNT(pom_tab_TraNag_row As DataRow) As CDNHeal.Kontrahent
 
-        Dim kontrahent As CDNHeal.Kontrahent '#CDNHeal.Kontrahent
-        kontrahent = New CDNHeal.Kontrahent
-        kontrahent = Nothing
+        Dim kontrahent As CDNHeal.Kontrahent = Nothing '#CDNHeal.Kontrahent
 
         ' Spaces and hyphens are removed and letters are upper-cased, e.g. "pl 123-456-78" becomes
         ' "PL12345678". The & "" turns a DBNull cell into an empty string.
@@ -734,10 +732,7 @@ Module Module_KNT
     ''' </summary>
     Public Function Oddaj_KNT(pom_tab_TraNag_row As DataRow) As CDNHeal.Kontrahent
 
-        Dim pom_KNT As CDNHeal.Kontrahent = Nothing
         Dim kontrahent As CDNHeal.Kontrahent '#CDNHeal.Kontrahent
-        kontrahent = New CDNHeal.Kontrahent
-        kontrahent = Nothing
 
         Dim PomNip = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim
 
@@ -810,9 +805,7 @@ Module Module_KNT
             End If
         End If
 
-        pom_KNT = kontrahent
-
-        Return pom_KNT
+        Return kontrahent
     End Function
 
 End Module
