@@ -380,7 +380,7 @@ Public Class Form1
                             __Registry.Podmiot = pom_Podmiot
                             __Registry.NipE = pom_Podmiot.NipE
                             'Atrybut KNT Przy tym, że nie załadowałem NIEZNANEGO (szczególnie po NIP-ie) kontrahenta
-                            If __Atrybut_KNT.ToString.Trim.ToUpper <> "BRAK" And __Atrybut_KNT_ID <> 0 And pom_Podmiot.ID > 1 Then
+                            If __Atrybut_KNT.Trim.ToUpper <> "BRAK" And __Atrybut_KNT_ID <> 0 And pom_Podmiot.ID > 1 Then
                                 'Jeżeli istnieje Kolumna AtrybutKNT (w arkuszu) to go uzupełniaj
 
                                 Dim __Atrybuty As Object = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_KntID = " & pom_Podmiot.ID & " ")
@@ -424,7 +424,7 @@ Public Class Form1
 
                             ' The VAT entry attribute takes its value from the same sheet column
                             ' as the partner attribute, under a separate definition ID.
-                            If __Atrybut_KNT.ToString.Trim.ToUpper <> "BRAK" And __Atrybut_VAT_KNT_ID <> 0 Then
+                            If __Atrybut_KNT.Trim.ToUpper <> "BRAK" And __Atrybut_VAT_KNT_ID <> 0 Then
 
                                 Dim AV As CDNRVAT.AtrybutVATClass 'RegistryAtrybut
                                 AV = __Registry.Atrybuty.AddNew
@@ -432,7 +432,7 @@ Public Class Form1
                                 AV.WartoscTxt = _DataTable_Row(__Atrybut_KNT)
                             End If
 
-                            If __Atrybut_DOK.ToString.Trim.ToUpper <> "BRAK" And __Atrybut_DOK_ID <> 0 Then
+                            If __Atrybut_DOK.Trim.ToUpper <> "BRAK" And __Atrybut_DOK_ID <> 0 Then
 
                                 Dim AV As CDNRVAT.AtrybutVATClass 'RegistryAtrybut
                                 AV = __Registry.Atrybuty.AddNew
@@ -442,12 +442,12 @@ Public Class Form1
 
                             ' Keeps the previous entry's type when the column is "BRAK". Because
                             ' the initial value is "", no margin handling happens then.
-                            If __Kolumna_z_typem_dokumentu.ToString.Trim.ToUpper <> "BRAK" Then
+                            If __Kolumna_z_typem_dokumentu.Trim.ToUpper <> "BRAK" Then
                                 __Typ_Dokumentu = _DataTable_Row(__Kolumna_z_typem_dokumentu).ToString.Trim.ToUpper
                             End If
 
                             If Generuj_Dokument_Marzy Then
-                                If __Kolumna_z_wartoscia_Marzy.ToString.Trim.ToUpper <> "BRAK" Then
+                                If __Kolumna_z_wartoscia_Marzy.Trim.ToUpper <> "BRAK" Then
                                     __KwotaMarzy = _DataTable_Row(__Kolumna_z_wartoscia_Marzy) & ""
                                 End If
                             End If
@@ -727,23 +727,23 @@ Public Class Form1
                             ' rows with the same key become several elements of one entry.
                             If __NETTOWal_0.Trim.ToUpper <> "BRAK" Then
                                 If _DataTable_Row(__NETTOWal_0) & "" <> "" AndAlso _DataTable_Row(__NETTOWal_0) & "" <> 0 Then
-                                    Dodaj_Element(0, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
+                                    Dodaj_Element(0, __Registry, _DataTable_Row, __Typ_Dokumentu = "M")
                                 End If
                             End If
                             If __NETTOWal_8.Trim.ToUpper <> "BRAK" Then
                                 If _DataTable_Row(__NETTOWal_8) & "" <> "" AndAlso _DataTable_Row(__NETTOWal_8) & "" <> 0 Then
-                                    Dodaj_Element(8, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
+                                    Dodaj_Element(8, __Registry, _DataTable_Row, __Typ_Dokumentu = "M")
                                 End If
                             End If
                             If __NETTOWal_23.Trim.ToUpper <> "BRAK" Then
                                 If _DataTable_Row(__NETTOWal_23) & "" <> "" AndAlso _DataTable_Row(__NETTOWal_23) & "" <> 0 Then
-                                    Dodaj_Element(23, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
+                                    Dodaj_Element(23, __Registry, _DataTable_Row, __Typ_Dokumentu = "M")
                                 End If
                             End If
 
                         Else
                             If _DataTable_Row(__NETTOWal) & "" <> "" AndAlso _DataTable_Row(__NETTOWal) & "" <> 0 Then
-                                Dodaj_Element(-1, __Registry, _DataTable_Row, IIf(__Typ_Dokumentu = "M", True, False))
+                                Dodaj_Element(-1, __Registry, _DataTable_Row, __Typ_Dokumentu = "M")
                             End If
                         End If
 
@@ -1233,7 +1233,7 @@ Public Class Form1
             Dim Zapytanie_SQL As String
             Try
                 For Each __Podmiot_pom_n As String In __Podmiot_pom
-                    pom_Podmiot = pom_Podmiot & IIf(pom_Podmiot.Trim <> "", ",", "") & "[" & __Podmiot_pom_n.ToString.Trim & "]"
+                    pom_Podmiot = pom_Podmiot & IIf(pom_Podmiot.Trim <> "", ",", "") & "[" & __Podmiot_pom_n.Trim & "]"
                 Next
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, False, "", False, False)
