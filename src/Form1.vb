@@ -879,17 +879,17 @@ Public Class Form1
     ''' Adds one element to rVat. stVAT selects which rate's amount columns are read: 0, 8 or 23, or
     ''' -1 for the single NETTOWal column. A configured rate column overrides stVAT.
     ''' </summary>
-    Private Sub Dodaj_Element(ByVal stVAT As Integer, ByRef rVat As CDNRVAT.VATClass, ByVal pom_tab_TraNag_row As DataRow, ByVal _Typ_Marza As Boolean)
+    Private Sub Dodaj_Element(ByVal stVAT As Integer, ByRef rVat As CDNRVAT.VATClass, ByVal _DataTable_Row As DataRow, ByVal _Typ_Marza As Boolean)
 
 
         Dim Vat_ElementNTW As CDNRVAT.VATElement = rVat.Elementy.AddNew
 
         If __Kategoria_POS.Trim.ToUpper <> "BRAK" Then
-            Dim Kategoria As CDNHeal.Kategoria = JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & CStr(pom_tab_TraNag_row(__Kategoria_POS) & "").Replace("'", "''") & "'")
+            Dim Kategoria As CDNHeal.Kategoria = JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & CStr(_DataTable_Row(__Kategoria_POS) & "").Replace("'", "''") & "'")
             Vat_ElementNTW.Kategoria = Kategoria
         End If
         If __Kategoria_POS2.Trim.ToUpper <> "BRAK" Then
-            Dim Kategoria As CDNHeal.Kategoria = JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & CStr(pom_tab_TraNag_row(__Kategoria_POS2) & "").Replace("'", "''") & "'")
+            Dim Kategoria As CDNHeal.Kategoria = JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & CStr(_DataTable_Row(__Kategoria_POS2) & "").Replace("'", "''") & "'")
             Vat_ElementNTW.Kategoria2 = Kategoria
         End If
 
@@ -897,8 +897,8 @@ Public Class Form1
             ' And binds tighter than Or, so "0" counts here only for margin entries, while "NP"
             ' and "ZW" always take this branch. In a non-margin entry, "0" goes to the numeric
             ' branch as a taxed zero rate.
-            If _Typ_Marza And pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim = "0" Or pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim = "NP" Or pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim = "ZW" Then
-                If _Typ_Marza And pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim = "0" Or pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim = "NP" Then
+            If _Typ_Marza And _DataTable_Row(__STAWKA_VAT).ToString.Trim = "0" Or _DataTable_Row(__STAWKA_VAT).ToString.Trim = "NP" Or _DataTable_Row(__STAWKA_VAT).ToString.Trim = "ZW" Then
+                If _Typ_Marza And _DataTable_Row(__STAWKA_VAT).ToString.Trim = "0" Or _DataTable_Row(__STAWKA_VAT).ToString.Trim = "NP" Then
                     Vat_ElementNTW.Stawka = 0 '(wybieraj bez "%")
                     Vat_ElementNTW.Flaga = CDNRVAT.FlagaTypeEnum.VAT_NIEPODLEGAJACA
                 Else
@@ -911,13 +911,13 @@ Public Class Form1
                     ' Values below 1 are treated as fractions, so 0.23 becomes 23. Text such as
                     ' "23%" fails the comparison and falls to the catch, which strips "%" to give
                     ' 23.
-                    If pom_tab_TraNag_row(__STAWKA_VAT) < 1 Then
-                        Vat_ElementNTW.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT) & "") * 100
+                    If _DataTable_Row(__STAWKA_VAT) < 1 Then
+                        Vat_ElementNTW.Stawka = (_DataTable_Row(__STAWKA_VAT) & "") * 100
                     Else
-                        Vat_ElementNTW.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT) & "").ToString.Replace("%", "")
+                        Vat_ElementNTW.Stawka = (_DataTable_Row(__STAWKA_VAT) & "").ToString.Replace("%", "")
                     End If
                 Catch ex As Exception
-                    Vat_ElementNTW.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT) & "").ToString.Replace("%", "")
+                    Vat_ElementNTW.Stawka = (_DataTable_Row(__STAWKA_VAT) & "").ToString.Replace("%", "")
                 End Try
             End If
         Else
@@ -931,7 +931,7 @@ Public Class Form1
         ' "ZW".
         If __Status_VAT.Trim.ToUpper <> "BRAK" Then
 
-            Select Case pom_tab_TraNag_row(__Status_VAT).ToString.ToUpper & ""
+            Select Case _DataTable_Row(__Status_VAT).ToString.ToUpper & ""
                 Case "ZWOLNIONA" : Vat_ElementNTW.Flaga = CDNRVAT.FlagaTypeEnum.VAT_ZWOLNIONA
                 Case "OPODATKOWANA" : Vat_ElementNTW.Flaga = CDNRVAT.FlagaTypeEnum.VAT_OPODATKOWANA
                 Case "NIE PODLEGA" : Vat_ElementNTW.Flaga = CDNRVAT.FlagaTypeEnum.VAT_NIEPODLEGAJACA
@@ -944,7 +944,7 @@ Public Class Form1
         ' element as it was.
         If ComboBox1.Text = "Sprzedaż" Then
             If __UWZ_W_PROPORCJI.Trim.ToUpper <> "BRAK" Then
-                Select Case pom_tab_TraNag_row(__UWZ_W_PROPORCJI).ToString.ToUpper & ""
+                Select Case _DataTable_Row(__UWZ_W_PROPORCJI).ToString.ToUpper & ""
                     Case "UWZGLĘDNIAJ" : Vat_ElementNTW.Odliczenia = CDNRVAT.OdliczeniaTypeEnum.V_ODLICZENIA
                     Case "NIE UWZGLĘDNIAJ" : Vat_ElementNTW.Odliczenia = CDNRVAT.OdliczeniaTypeEnum.BEZ_ODLICZEN
                     Case "TYLKO W MIANOWNIKU" : Vat_ElementNTW.Odliczenia = CDNRVAT.OdliczeniaTypeEnum.ODLICZENIA_WARUNKOWE
@@ -953,7 +953,7 @@ Public Class Form1
         Else
             'Zakup
             If __ODLICZENIA_VAT.Trim.ToUpper <> "BRAK" Then
-                Select Case pom_tab_TraNag_row(__ODLICZENIA_VAT).ToString.ToUpper & ""
+                Select Case _DataTable_Row(__ODLICZENIA_VAT).ToString.ToUpper & ""
                     Case "TAK" : Vat_ElementNTW.Odliczenia = CDNRVAT.OdliczeniaTypeEnum.V_ODLICZENIA
                     Case "NIE" : Vat_ElementNTW.Odliczenia = CDNRVAT.OdliczeniaTypeEnum.BEZ_ODLICZEN
                     Case "WARUNKOWO" : Vat_ElementNTW.Odliczenia = CDNRVAT.OdliczeniaTypeEnum.ODLICZENIA_WARUNKOWE
@@ -962,7 +962,7 @@ Public Class Form1
 
             If __Rodzaj_zakupu.Trim.ToUpper <> "BRAK" Then
 
-                Dim pom_Rodzaj_zakupu As String = pom_tab_TraNag_row(__Rodzaj_zakupu).ToString.ToUpper & ""
+                Dim pom_Rodzaj_zakupu As String = _DataTable_Row(__Rodzaj_zakupu).ToString.ToUpper & ""
 
                 ' Same substring mapping as for Sposob_rozliczenia, applied in order before the
                 ' match.
@@ -990,71 +990,71 @@ Public Class Form1
         ' PLN.
         Select Case stVAT
             Case -1 ' "Razem - netto waluta podstawowa" --- "Razem - kwota VAT waluta podstawowa"
-                If __NETTOWal.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = pom_tab_TraNag_row(__NETTOWal) & ""
-                If __VATWal.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = pom_tab_TraNag_row(__VATWal) & ""
+                If __NETTOWal.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = _DataTable_Row(__NETTOWal) & ""
+                If __VATWal.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = _DataTable_Row(__VATWal) & ""
                 If __Waluta.Trim.ToUpper <> "BRAK" Then
                     Dim waluta As String = "PLN"
                     If Mid(__Waluta, 1, 1) = "@" Then
                         waluta = Mid(__Waluta, 2)
                     Else
-                        waluta = pom_tab_TraNag_row(__Waluta) & ""
+                        waluta = _DataTable_Row(__Waluta) & ""
                     End If
                     If waluta <> "PLN" Then
-                        If __NettoSys.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = pom_tab_TraNag_row(__NettoSys) & ""
-                        If __NettoSysDoVAT.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = pom_tab_TraNag_row(__NettoSysDoVAT) & ""
-                        If __VATSys.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = pom_tab_TraNag_row(__VATSys) & ""
-                        If __VATSysDoVAT.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = pom_tab_TraNag_row(__VATSysDoVAT) & ""
+                        If __NettoSys.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = _DataTable_Row(__NettoSys) & ""
+                        If __NettoSysDoVAT.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = _DataTable_Row(__NettoSysDoVAT) & ""
+                        If __VATSys.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = _DataTable_Row(__VATSys) & ""
+                        If __VATSysDoVAT.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = _DataTable_Row(__VATSysDoVAT) & ""
                     End If
                 End If
             Case 0
-                If __NETTOWal_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = pom_tab_TraNag_row(__NETTOWal_0) & ""
-                If __VATWal_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = pom_tab_TraNag_row(__VATWal_0) & ""
+                If __NETTOWal_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = _DataTable_Row(__NETTOWal_0) & ""
+                If __VATWal_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = _DataTable_Row(__VATWal_0) & ""
                 If __Waluta.Trim.ToUpper <> "BRAK" Then
                     Dim waluta As String = "PLN"
                     If Mid(__Waluta, 1, 1) = "@" Then
                         waluta = Mid(__Waluta, 2)
                     Else
-                        waluta = pom_tab_TraNag_row(__Waluta) & ""
+                        waluta = _DataTable_Row(__Waluta) & ""
                     End If
                     If waluta <> "PLN" Then
-                        If __NettoSys_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = pom_tab_TraNag_row(__NettoSys_0) & ""
-                        If __NettoSysDoVAT_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = pom_tab_TraNag_row(__NettoSysDoVAT_0) & ""
-                        If __VATSys_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = pom_tab_TraNag_row(__VATSys_0) & ""
-                        If __VATSysDoVAT_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = pom_tab_TraNag_row(__VATSysDoVAT_0) & ""
+                        If __NettoSys_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = _DataTable_Row(__NettoSys_0) & ""
+                        If __NettoSysDoVAT_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = _DataTable_Row(__NettoSysDoVAT_0) & ""
+                        If __VATSys_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = _DataTable_Row(__VATSys_0) & ""
+                        If __VATSysDoVAT_0.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = _DataTable_Row(__VATSysDoVAT_0) & ""
                     End If
                 End If
             Case 8
-                If __NETTOWal_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = pom_tab_TraNag_row(__NETTOWal_8) & ""
-                If __VATWal_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = pom_tab_TraNag_row(__VATWal_8) & ""
+                If __NETTOWal_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = _DataTable_Row(__NETTOWal_8) & ""
+                If __VATWal_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = _DataTable_Row(__VATWal_8) & ""
                 If __Waluta.Trim.ToUpper <> "BRAK" Then
                     Dim waluta As String = "PLN"
                     If Mid(__Waluta, 1, 1) = "@" Then
                         waluta = Mid(__Waluta, 2)
                     Else
-                        waluta = pom_tab_TraNag_row(__Waluta) & ""
+                        waluta = _DataTable_Row(__Waluta) & ""
                     End If
                     If waluta <> "PLN" Then
-                        If __NettoSys_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = pom_tab_TraNag_row(__NettoSys_8) & ""
-                        If __NettoSysDoVAT_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = pom_tab_TraNag_row(__NettoSysDoVAT_8) & ""
-                        If __VATSys_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = pom_tab_TraNag_row(__VATSys_8) & ""
-                        If __VATSysDoVAT_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = pom_tab_TraNag_row(__VATSysDoVAT_8) & ""
+                        If __NettoSys_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = _DataTable_Row(__NettoSys_8) & ""
+                        If __NettoSysDoVAT_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = _DataTable_Row(__NettoSysDoVAT_8) & ""
+                        If __VATSys_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = _DataTable_Row(__VATSys_8) & ""
+                        If __VATSysDoVAT_8.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = _DataTable_Row(__VATSysDoVAT_8) & ""
                     End If
                 End If
             Case 23
-                If __NETTOWal_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = pom_tab_TraNag_row(__NETTOWal_23) & ""
-                If __VATWal_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = pom_tab_TraNag_row(__VATWal_23) & ""
+                If __NETTOWal_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.Netto = _DataTable_Row(__NETTOWal_23) & ""
+                If __VATWal_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VAT = _DataTable_Row(__VATWal_23) & ""
                 If __Waluta.Trim.ToUpper <> "BRAK" Then
                     Dim waluta As String = "PLN"
                     If Mid(__Waluta, 1, 1) = "@" Then
                         waluta = Mid(__Waluta, 2)
                     Else
-                        waluta = pom_tab_TraNag_row(__Waluta) & ""
+                        waluta = _DataTable_Row(__Waluta) & ""
                     End If
                     If waluta <> "PLN" Then
-                        If __NettoSys_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = pom_tab_TraNag_row(__NettoSys_23) & ""
-                        If __NettoSysDoVAT_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = pom_tab_TraNag_row(__NettoSysDoVAT_23) & ""
-                        If __VATSys_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = pom_tab_TraNag_row(__VATSys_23) & ""
-                        If __VATSysDoVAT_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = pom_tab_TraNag_row(__VATSysDoVAT_23) & ""
+                        If __NettoSys_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSys = _DataTable_Row(__NettoSys_23) & ""
+                        If __NettoSysDoVAT_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.NettoSysDoVAT = _DataTable_Row(__NettoSysDoVAT_23) & ""
+                        If __VATSys_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSys = _DataTable_Row(__VATSys_23) & ""
+                        If __VATSysDoVAT_23.Trim.ToUpper <> "BRAK" Then Vat_ElementNTW.VATSysDoVAT = _DataTable_Row(__VATSysDoVAT_23) & ""
                     End If
                 End If
 

@@ -564,13 +564,13 @@ Module Module_KNT
     ''' Country, export type and acronym come from the NIP. If creating is switched off or anything
     ''' fails, the generic "!NIEOKREŚLONY!" contractor is returned instead.
     ''' </summary>
-    Public Function Dodaj_KNT(pom_tab_TraNag_row As DataRow) As CDNHeal.Kontrahent
+    Public Function Dodaj_KNT(_DataTable_Row As DataRow) As CDNHeal.Kontrahent
 
         Dim kontrahent As CDNHeal.Kontrahent = Nothing '#CDNHeal.Kontrahent
 
         ' Spaces and hyphens are removed and letters are upper-cased, e.g. "pl 123-456-78" becomes
         ' "PL12345678". The & "" turns a DBNull cell into an empty string.
-        Dim PomNip = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper
+        Dim PomNip = (_DataTable_Row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper
 
         ' Without the create option, no contractor is added and the generic one is used straight
         ' away.
@@ -647,14 +647,14 @@ Module Module_KNT
 
                 ' Each address setting names a column of the document row. "BRAK" in any case
                 ' skips that field, and & "" turns a DBNull cell into "".
-                If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then kontrahent.Adres.Ulica = pom_tab_TraNag_row(__Podmiot_Ulica) & ""
-                If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then kontrahent.Adres.KodPocztowyZKreska = pom_tab_TraNag_row(__Podmiot_Kod_Pocztowy) & "" ' #Kod
+                If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then kontrahent.Adres.Ulica = _DataTable_Row(__Podmiot_Ulica) & ""
+                If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then kontrahent.Adres.KodPocztowyZKreska = _DataTable_Row(__Podmiot_Kod_Pocztowy) & "" ' #Kod
                 If __Podmiot_Miasto.Trim.ToUpper <> "BRAK" Then
                     ' The same city column fills both Miasto and Poczta.
-                    kontrahent.Adres.Miasto = pom_tab_TraNag_row(__Podmiot_Miasto) & ""
-                    kontrahent.Adres.Poczta = pom_tab_TraNag_row(__Podmiot_Miasto) & ""
+                    kontrahent.Adres.Miasto = _DataTable_Row(__Podmiot_Miasto) & ""
+                    kontrahent.Adres.Poczta = _DataTable_Row(__Podmiot_Miasto) & ""
                 End If
-                If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then kontrahent.Adres.Kraj = pom_tab_TraNag_row(__Podmiot_Kraj) & ""
+                If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then kontrahent.Adres.Kraj = _DataTable_Row(__Podmiot_Kraj) & ""
 
                 sesja_KNT.Save()
 
@@ -670,12 +670,12 @@ Module Module_KNT
                 ' Any failure above, including a failed Save, ends here. The fallback itself runs
                 ' outside any Try, so if the generic contractor cannot be loaded, the exception
                 ' reaches the caller.
-                kontrahent = Uzyj_KNT_Nieokreslony(kontrahent, pom_tab_TraNag_row)
+                kontrahent = Uzyj_KNT_Nieokreslony(kontrahent, _DataTable_Row)
             End Try
         Else
             JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PBrak kontrahenta: " & __Podmiot_Wartosc & " , NIP: " & PomNip & ",|a nie zaznaczono zakładania kontrahentów!|Użyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)
             ' Same fallback as after a failed add, and it is not wrapped in a Try either.
-            kontrahent = Uzyj_KNT_Nieokreslony(kontrahent, pom_tab_TraNag_row)
+            kontrahent = Uzyj_KNT_Nieokreslony(kontrahent, _DataTable_Row)
         End If
 
         Return kontrahent
@@ -687,7 +687,7 @@ Module Module_KNT
     ''' its country, NIP, name and address with the document's data. Nothing here calls Save, so the
     ''' changes exist only on the returned object.
     ''' </summary>
-    Private Function Uzyj_KNT_Nieokreslony(rKontrahent As CDNHeal.Kontrahent, pom_tab_TraNag_row As DataRow) As CDNHeal.Kontrahent
+    Private Function Uzyj_KNT_Nieokreslony(rKontrahent As CDNHeal.Kontrahent, _DataTable_Row As DataRow) As CDNHeal.Kontrahent
 
         sesja_KNT = JK_OPT_Login.CreateSession
 
@@ -696,13 +696,13 @@ Module Module_KNT
         rKontrahent = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & "!NIEOKREŚLONY!" & "'") '#CDN.Kontrahenci
 
         ' kod ISO Kraju
-        If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then rKontrahent.KrajISO = (pom_tab_TraNag_row(__Nip_ISO) & "").ToString.Replace(" ", "").Replace("-", "").Trim
+        If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then rKontrahent.KrajISO = (_DataTable_Row(__Nip_ISO) & "").ToString.Replace(" ", "").Replace("-", "").Trim
 
         ' NIP
-        If (pom_tab_TraNag_row(__Nip) & "").ToString.Trim <> "" Then
+        If (_DataTable_Row(__Nip) & "").ToString.Trim <> "" Then
             ' The country code is stripped from the NIP, e.g. cell "DE 123-456" with KrajISO "DE"
             ' gives "123456".
-            rKontrahent.NipE = ((pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Replace(rKontrahent.KrajISO, "").Trim)
+            rKontrahent.NipE = ((_DataTable_Row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Replace(rKontrahent.KrajISO, "").Trim)
         Else
             rKontrahent.NipE = ""
         End If
@@ -712,13 +712,13 @@ Module Module_KNT
         rKontrahent.Nazwa2 = Mid(__Podmiot_Nazwa_Wartosc, 51, 50)
         rKontrahent.Nazwa3 = Mid(__Podmiot_Nazwa_Wartosc, 101, 50)
 
-        If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Ulica = pom_tab_TraNag_row(__Podmiot_Ulica) & ""
-        If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.KodPocztowyZKreska = pom_tab_TraNag_row(__Podmiot_Kod_Pocztowy) & "" ' #Kod
+        If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Ulica = _DataTable_Row(__Podmiot_Ulica) & ""
+        If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.KodPocztowyZKreska = _DataTable_Row(__Podmiot_Kod_Pocztowy) & "" ' #Kod
         If __Podmiot_Miasto.Trim.ToUpper <> "BRAK" Then
-            rKontrahent.Adres.Miasto = pom_tab_TraNag_row(__Podmiot_Miasto) & ""
-            rKontrahent.Adres.Poczta = pom_tab_TraNag_row(__Podmiot_Miasto) & ""
+            rKontrahent.Adres.Miasto = _DataTable_Row(__Podmiot_Miasto) & ""
+            rKontrahent.Adres.Poczta = _DataTable_Row(__Podmiot_Miasto) & ""
         End If
-        If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Kraj = pom_tab_TraNag_row(__Podmiot_Kraj) & ""
+        If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Kraj = _DataTable_Row(__Podmiot_Kraj) & ""
 
         Return rKontrahent
 
@@ -730,11 +730,11 @@ Module Module_KNT
     ''' so the nested Catch blocks define the fallback order. Contractors returned by Dodaj_KNT
     ''' belong to sesja_KNT, not JK_OPT_Sesja.
     ''' </summary>
-    Public Function Oddaj_KNT(pom_tab_TraNag_row As DataRow) As CDNHeal.Kontrahent
+    Public Function Oddaj_KNT(_DataTable_Row As DataRow) As CDNHeal.Kontrahent
 
         Dim kontrahent As CDNHeal.Kontrahent '#CDNHeal.Kontrahent
 
-        Dim PomNip = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim
+        Dim PomNip = (_DataTable_Row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim
 
         ' Code first. On a miss, the NIP is tried if it is present; otherwise a new contractor is
         ' added directly. A miss on the NIP also leads to Dodaj_KNT.
@@ -749,11 +749,11 @@ Module Module_KNT
                         kontrahent = JK_OPT_Sesja.createObject("CDN.Kontrahenci").Item("Knt_Nip='" & PomNip.Replace("'", "''") & "'") '#CDN.Kontrahenci
                     Else
                         JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PNie znalazłem po akronimie, NIP jest pusty, zakładam nowego kontrahenta...", False, "", False, False)
-                        kontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                        kontrahent = Dodaj_KNT(_DataTable_Row)
                     End If
                 Catch ex_1 As Exception
                     JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie ani po akronimie, zakładam nowego kontrahenta...", False, "", False, False)
-                    kontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                    kontrahent = Dodaj_KNT(_DataTable_Row)
                 End Try
             End Try
         Else
@@ -767,7 +767,7 @@ Module Module_KNT
                         ' "123456789".
                         If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then
                             'powiekszony nip = nip kraju + nip
-                            PomNip = PomNip.Replace(pom_tab_TraNag_row(__Nip_ISO) & "", "")
+                            PomNip = PomNip.Replace(_DataTable_Row(__Nip_ISO) & "", "")
                         End If
 
                         kontrahent = JK_OPT_Sesja.createObject("CDN.Kontrahenci").Item("Knt_Nip='" & PomNip.Replace("'", "''") & "'") '#CDN.Kontrahenci
@@ -781,7 +781,7 @@ Module Module_KNT
                         kontrahent = JK_OPT_Sesja.createObject("CDN.Kontrahenci").Item("Knt_Kod='" & __Podmiot_Wartosc.Trim.Replace("'", "''") & "'") '#CDN.Kontrahenci
                     Catch ex_1 As Exception
                         JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie ani po akronimie, zakładam nowego kontrahenta...", False, "", False, False)
-                        kontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                        kontrahent = Dodaj_KNT(_DataTable_Row)
                     End Try
                 End Try
             Else
@@ -791,16 +791,16 @@ Module Module_KNT
                     If PomNip <> "" Then
                         If __Nip_ISO <> "BRAK" AndAlso __Nip_ISO <> "" Then
                             'powiekszony nip = nip kraju + nip
-                            PomNip = PomNip.Replace(pom_tab_TraNag_row(__Nip_ISO) & "", "")
+                            PomNip = PomNip.Replace(_DataTable_Row(__Nip_ISO) & "", "")
                         End If
                         kontrahent = JK_OPT_Sesja.createObject("CDN.Kontrahenci").Item("Knt_Nip='" & PomNip.Replace("'", "''") & "'") '#CDN.Kontrahenci
                     Else
                         JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie , zakładam nowego kontrahenta...", False, "", False, False)
-                        kontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                        kontrahent = Dodaj_KNT(_DataTable_Row)
                     End If
                 Catch ex As Exception
                     JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie , zakładam nowego kontrahenta...", False, "", False, False)
-                    kontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                    kontrahent = Dodaj_KNT(_DataTable_Row)
                 End Try
             End If
         End If
