@@ -67,8 +67,8 @@ Module Module_KNT
     Public __ODLICZENIA_VAT As String
     Public __Status_VAT As String
     Public __Rodzaj_zakupu As String
-    Public __Rodzaj_zakupu_Mapowanie0 As String
-    Public __Rodzaj_zakupu_Mapowanie1() As String
+    Public __Rodzaj_zakupu_Mapowanie_Tekst As String
+    Public __Rodzaj_zakupu_Mapowanie_Wpisy() As String
     Public __NETTOWal As String
     Public __NettoSys As String
     Public __NettoSysDoVAT As String
@@ -111,8 +111,8 @@ Module Module_KNT
     Public __Forma_Platnosci As String
 
     Public __Sposob_rozliczenia As String
-    Public __Sposob_rozliczenia_Mapowanie0 As String
-    Public __Sposob_rozliczenia_Mapowanie1() As String
+    Public __Sposob_rozliczenia_Mapowanie_Tekst As String
+    Public __Sposob_rozliczenia_Mapowanie_Wpisy() As String
     Public __SprawdzDuplikatVATEx As String
 
     'nowe
@@ -170,7 +170,7 @@ Module Module_KNT
         ' Read without the '.' to '#' swap. Here '#' separates the parts of each mapping entry, so
         ' a swapped dot would add a split point. Only Odczytaj_Parametry_Kolumn splits this text;
         ' here the list is just emptied.
-        __Rodzaj_zakupu_Mapowanie0 = JK_Rejestry.Rejestr_Odczytaj("Rodzaj_zakupu_Mapowanie", False).ToString
+        __Rodzaj_zakupu_Mapowanie_Tekst = JK_Rejestry.Rejestr_Odczytaj("Rodzaj_zakupu_Mapowanie", False).ToString
         __Rodzaj_zakupu_Mapowanie = New ArrayList
         __NETTOWal = JK_Rejestry.Rejestr_Odczytaj("NETTOWal", False).ToString.Replace(".", "#")
         __NettoSys = JK_Rejestry.Rejestr_Odczytaj("NettoSys", False).ToString.Replace(".", "#")
@@ -210,7 +210,7 @@ Module Module_KNT
         __Forma_Platnosci = JK_Rejestry.Rejestr_Odczytaj("Forma_Platnosci", False).ToString.Replace(".", "#")
 
         __Sposob_rozliczenia = JK_Rejestry.Rejestr_Odczytaj("Sposob_rozliczenia", False).ToString.Replace(".", "#")
-        __Sposob_rozliczenia_Mapowanie0 = JK_Rejestry.Rejestr_Odczytaj("Sposob_rozliczenia_Mapowanie", False).ToString
+        __Sposob_rozliczenia_Mapowanie_Tekst = JK_Rejestry.Rejestr_Odczytaj("Sposob_rozliczenia_Mapowanie", False).ToString
         __Sposob_rozliczenia_Mapowanie = New ArrayList
         __SprawdzDuplikatVATEx = JK_Rejestry.Rejestr_Odczytaj("Sprawdz_Duplikat_VAT", False).ToString.Replace(".", "#")
 
@@ -357,15 +357,15 @@ Module Module_KNT
                         Case "Rodzaj_zakupu_Mapowanie"
                             ' Read again without '.' turned into '#', as the settings path
                             ' does, so a dot in a mapping entry is no extra split point below.
-                            __Rodzaj_zakupu_Mapowanie0 = pomTR(IIf(Czy_Sprzedaz, "JK_ImportVAT_AUTO1_Sprzedaz", "JK_ImportVAT_AUTO1_Zakup")).ToString
+                            __Rodzaj_zakupu_Mapowanie_Tekst = pomTR(IIf(Czy_Sprzedaz, "JK_ImportVAT_AUTO1_Sprzedaz", "JK_ImportVAT_AUTO1_Zakup")).ToString
                             __Rodzaj_zakupu_Mapowanie = New ArrayList
 
                             Try
                                 ' Entries are separated by ';' and the parts of each entry by '#',
                                 ' so "A#X;B#Y" gives {"A","X"} and {"B","Y"}. An empty value gives
                                 ' a single entry {""}.
-                                __Rodzaj_zakupu_Mapowanie1 = __Rodzaj_zakupu_Mapowanie0.Split(";"c)
-                                For Each m1 In __Rodzaj_zakupu_Mapowanie1
+                                __Rodzaj_zakupu_Mapowanie_Wpisy = __Rodzaj_zakupu_Mapowanie_Tekst.Split(";"c)
+                                For Each m1 In __Rodzaj_zakupu_Mapowanie_Wpisy
                                     __Rodzaj_zakupu_Mapowanie.Add(m1.Split("#"c))
                                 Next
                             Catch ex As Exception
@@ -397,12 +397,12 @@ Module Module_KNT
                         Case "Sposob_rozliczenia"
                             __Sposob_rozliczenia = PomWartosc
                         Case "Sposob_rozliczenia_Mapowanie"
-                            __Sposob_rozliczenia_Mapowanie0 = pomTR(IIf(Czy_Sprzedaz, "JK_ImportVAT_AUTO1_Sprzedaz", "JK_ImportVAT_AUTO1_Zakup")).ToString
+                            __Sposob_rozliczenia_Mapowanie_Tekst = pomTR(IIf(Czy_Sprzedaz, "JK_ImportVAT_AUTO1_Sprzedaz", "JK_ImportVAT_AUTO1_Zakup")).ToString
 
                             __Sposob_rozliczenia_Mapowanie = New ArrayList
                             Try
-                                __Sposob_rozliczenia_Mapowanie1 = __Sposob_rozliczenia_Mapowanie0.Split(";"c)
-                                For Each mn In __Sposob_rozliczenia_Mapowanie1
+                                __Sposob_rozliczenia_Mapowanie_Wpisy = __Sposob_rozliczenia_Mapowanie_Tekst.Split(";"c)
+                                For Each mn In __Sposob_rozliczenia_Mapowanie_Wpisy
                                     __Sposob_rozliczenia_Mapowanie.Add(mn.Split("#"c))
                                 Next
 
@@ -491,11 +491,11 @@ Module Module_KNT
             __ODLICZENIA_VAT = JK_Rejestry.Rejestr_Odczytaj("ODLICZENIA_VAT", False).ToString.Replace(".", "#")
             __Status_VAT = JK_Rejestry.Rejestr_Odczytaj("Status_VAT", False).ToString.Replace(".", "#")
             __Rodzaj_zakupu = JK_Rejestry.Rejestr_Odczytaj("Rodzaj_zakupu", False).ToString.Replace(".", "#")
-            __Rodzaj_zakupu_Mapowanie0 = JK_Rejestry.Rejestr_Odczytaj("Rodzaj_zakupu_Mapowanie", False).ToString
+            __Rodzaj_zakupu_Mapowanie_Tekst = JK_Rejestry.Rejestr_Odczytaj("Rodzaj_zakupu_Mapowanie", False).ToString
             __Rodzaj_zakupu_Mapowanie = New ArrayList
             Try
-                __Rodzaj_zakupu_Mapowanie1 = __Rodzaj_zakupu_Mapowanie0.Split(";"c)
-                For Each m1 In __Rodzaj_zakupu_Mapowanie1
+                __Rodzaj_zakupu_Mapowanie_Wpisy = __Rodzaj_zakupu_Mapowanie_Tekst.Split(";"c)
+                For Each m1 In __Rodzaj_zakupu_Mapowanie_Wpisy
                     __Rodzaj_zakupu_Mapowanie.Add(m1.Split("#"c))
                 Next
             Catch ex As Exception
@@ -537,11 +537,11 @@ Module Module_KNT
             If __Nip_ISO.Trim.ToUpper = "BRAK" Then __Nip_ISO = ""
             __Forma_Platnosci = JK_Rejestry.Rejestr_Odczytaj("Forma_Platnosci", False).ToString.Replace(".", "#")
             __Sposob_rozliczenia = JK_Rejestry.Rejestr_Odczytaj("Sposob_rozliczenia", False).ToString.Replace(".", "#")
-            __Sposob_rozliczenia_Mapowanie0 = JK_Rejestry.Rejestr_Odczytaj("Sposob_rozliczenia_Mapowanie", False).ToString
+            __Sposob_rozliczenia_Mapowanie_Tekst = JK_Rejestry.Rejestr_Odczytaj("Sposob_rozliczenia_Mapowanie", False).ToString
             __Sposob_rozliczenia_Mapowanie = New ArrayList
             Try
-                __Sposob_rozliczenia_Mapowanie1 = __Sposob_rozliczenia_Mapowanie0.Split(";"c)
-                For Each m1 In __Sposob_rozliczenia_Mapowanie1
+                __Sposob_rozliczenia_Mapowanie_Wpisy = __Sposob_rozliczenia_Mapowanie_Tekst.Split(";"c)
+                For Each m1 In __Sposob_rozliczenia_Mapowanie_Wpisy
                     __Sposob_rozliczenia_Mapowanie.Add(m1.Split("#"c))
                 Next
             Catch ex As Exception
