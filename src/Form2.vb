@@ -127,7 +127,7 @@ Public Class Form2
                                       "Anuluj",
                                       _Button_Ikona.Cancel_no,
                                       True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing) = JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat_DialogResult_Enum.Button2_Pierwszy Then
-            knf()
+            Kopiuj_Z_Konfiguracji()
         End If
     End Sub
 
@@ -136,7 +136,7 @@ Public Class Form2
     ''' and as the registry key, its registry value goes to both sale and purchase, and the String
     ''' flag is always 0.
     ''' </summary>
-    Private Sub knf()
+    Private Sub Kopiuj_Z_Konfiguracji()
         Dim zapytanie_ As String
         Dim zapytanie_2_start, zapytanie_2_koniec As String
 
@@ -168,7 +168,7 @@ Public Class Form2
                 Wczytaj_Ustawienia()
 
                 ' A client without saved rows gets the defaults written as soon as it is selected.
-                If DGV_Ustawienia.Rows.Count = 0 Then knf()
+                If DGV_Ustawienia.Rows.Count = 0 Then Kopiuj_Z_Konfiguracji()
             End If
         End If
     End Sub
