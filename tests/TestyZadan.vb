@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports JK_Bibliotekax_4
 
-''' <summary>One test a job, from the main window as a user works with it.</summary>
+''' <summary>What the program does, one test for each, from the main window as a user works with it.</summary>
 <TestFixture>
 Public Class TestyZadan
 
